@@ -84,10 +84,10 @@ Public Class Form1
                     AddLine(CodeLine, Cmt)
 
                 ElseIf InMethod Then
-                    Code.AppendLine(CodeLine)
+                    Code.Append(CodeLine & vbCrLf)
                     If CodeLine.Contains("End " & CurrentMethod) Then
                         If ShowMe Then
-                            Code.AppendLine("'End " & CurrentMethod & "....")
+                            Code.Append("'End " & CurrentMethod & "...." & vbCrLf)
                         End If
                         InMethod = False
                     End If
@@ -95,7 +95,7 @@ Public Class Form1
                 ElseIf IsDefine(CodeLine, CurrentDef) Then
                     CurrentMethod = CurrentDef
                     If ShowMe Then
-                        Code.AppendLine("'Begin " & CurrentMethod & "....")
+                        Code.Append("'Begin " & CurrentMethod & "...." & vbCrLf)
                     End If
                     AddLine(CodeLine, Cmt)
                     InMethod = True
@@ -132,23 +132,23 @@ Public Class Form1
 
                 ElseIf IsScopeEnd(CodeLine) Then
                     Array.Sort(MethCode)
-                    Code.AppendLine()
-                    Code.AppendLine("'Begin sorted methods **********")
+                    Code.Append(vbCrLf)
+                    Code.Append("'Begin sorted methods **********" & vbCrLf)
                     For Each Method In MethCode
-                        Code.AppendLine(Method.Code)
+                        Code.Append(Method.Code & vbCrLf)
                     Next
                     ' Drops the final newline left by the last method's code.
                     Code.Length -= 2
-                    Code.AppendLine("'End sorted methods ************")
-                    Code.AppendLine()
-                    Code.AppendLine(CodeLine)
+                    Code.Append("'End sorted methods ************" & vbCrLf)
+                    Code.Append(vbCrLf)
+                    Code.Append(CodeLine & vbCrLf)
                     MethCode = New MethodStruct() {}
 
                 ElseIf CodeLine > "" Then
                     AddLine(CodeLine, Cmt)
 
                 Else
-                    Code.AppendLine()
+                    Code.Append(vbCrLf)
                 End If
             End If
         Next
@@ -197,7 +197,7 @@ Public Class Form1
             Code.Append(Cmt)
             Cmt = ""
         End If
-        Code.AppendLine(Line)
+        Code.Append(Line & vbCrLf)
     End Sub
 
 

@@ -33,6 +33,7 @@ Public Class Form1
                 Next
                 '----------------------------------
                 sb &= Line & vbCrLf
+                ReDim Methods(-1)
             Else
                 '----------------------------------
                 If IsMethod(Line.Trim) Then
