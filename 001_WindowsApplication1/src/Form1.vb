@@ -51,8 +51,10 @@ Public Class Form1
             Me.Show()
 
         Else
+            Err.Clear()
             IO.File.Copy(Filename, Filename & ".undo", True)
-            SortMethods()
+            ' With no backup made, the file is left as it is.
+            If Err.Number = 0 Then SortMethods()
             Me.Close()
         End If
 
@@ -66,6 +68,8 @@ Public Class Form1
 
         Dim InMethod As Boolean
         Dim InCode As Boolean
+        Dim Bodiless As Boolean
+        Dim Lambdas As Integer
         Dim I As Integer
         Dim MethCode() As MethodStruct = New MethodStruct() {}
         Dim Method As New MethodStruct
@@ -78,6 +82,19 @@ Public Class Form1
         For Each CodeLine As String In Split(CodeList, vbCrLf)
             If CanProcess(CodeLine) Then
                 CurrentDef = LineDef(CodeLine.Trim(TrimChrs))
+
+                ' A MustOverride member, or a property whose next line is no Get or Set, has no End
+                ' line: its block is the header alone.
+                If Bodiless AndAlso Not System.Text.RegularExpressions.Regex.IsMatch(CodeLine, "^\s*(\w+\s+)*[GS]et\b") Then
+                    If ShowMe Then
+                        Method.Code &= "'End " & CurrentMethod & "...." & vbCrLf
+                    End If
+                    I = MethCode.Length
+                    ReDim Preserve MethCode(I)
+                    MethCode(I) = Method
+                    InCode = False
+                End If
+                Bodiless = False
 
                 ' Delegate and Declare are single lines, so they stay in place unsorted.
                 If IsDeclare(CurrentDef) Then
@@ -102,7 +119,12 @@ Public Class Form1
 
                 ElseIf InCode Then
                     Method.Code &= CodeLine & vbCrLf
-                    If CodeLine.Contains("End " & CurrentMethod) Then
+                    ' A multi-line lambda of the method's own kind ends with the same End line.
+                    If System.Text.RegularExpressions.Regex.IsMatch(CodeLine, "\b" & CurrentMethod & "\s*\([^)]*\)(\s+As\s+\S+)?\s*$") Then
+                        Lambdas += 1
+                    ElseIf CodeLine.Contains("End " & CurrentMethod) AndAlso Lambdas > 0 Then
+                        Lambdas -= 1
+                    ElseIf CodeLine.Contains("End " & CurrentMethod) Then
                         If ShowMe Then
                             Method.Code &= "'End " & CurrentMethod & "...." & vbCrLf
                         End If
@@ -126,6 +148,7 @@ Public Class Form1
                     End If
                     Method.Code &= CodeLine & vbCrLf
                     InCode = True
+                    Bodiless = CurrentDef = "Property" OrElse CodeLine.Contains("MustOverride")
 
                 ElseIf IsComment(CodeLine) Then
                     Cmt &= CodeLine & vbCrLf
@@ -137,11 +160,11 @@ Public Class Form1
                     For Each Method In MethCode
                         Code.Append(Method.Code & vbCrLf)
                     Next
-                    ' Drops the final newline left by the last method's code.
-                    Code.Length -= 2
+                    ' Drops the final newline left by the last method's code, if there is one.
+                    If MethCode.Length > 0 Then Code.Length -= 2
                     Code.Append("'End sorted methods ************" & vbCrLf)
                     Code.Append(vbCrLf)
-                    Code.Append(CodeLine & vbCrLf)
+                    AddLine(CodeLine, Cmt)
                     MethCode = New MethodStruct() {}
 
                 ElseIf CodeLine > "" Then
@@ -176,14 +199,15 @@ Public Class Form1
 
 
     ''' <summary>
-    ''' Returns the first space-separated word found in KeyWords, or Nothing if none. "End" is in
-    ''' the list, so "End Sub" yields "End" and is never read as a start.
+    ''' Returns the first space-separated word found in KeyWords before any comment, or Nothing if
+    ''' none. "End" is in the list, so "End Sub" yields "End" and is never read as a start.
     ''' </summary>
     Private Function LineDef(Line As String) As String
 
         On Error Resume Next
 
         For Each Key As String In Line.Split(" ")
+            If Key.StartsWith("'") Then Exit For
             If KeyWords.Contains(Key) Then
                 Return Key
             End If

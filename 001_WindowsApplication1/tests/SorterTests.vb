@@ -6,14 +6,20 @@ Public Class SorterTests
 
     Shared ReadOnly Original As String = "Imports System.Runtime.InteropServices
 
-Public Class Demo
+Public MustInherit Class Demo
 
     Private Count As Integer
+    Public Property Label As String
 
-    ' Zeta comes last.
+    ' This Sub comes last.
     Public Sub Zeta()
-        Count += 1
+        Dim Bump As Action = Sub()
+                                 Count += 1
+                             End Sub
+        Bump()
     End Sub
+
+    Public MustOverride Sub Reset()
 
 
     Public Enum Kind
@@ -56,12 +62,13 @@ Module Helpers
         Return """"
     End Function
 
+    ' Helpers ends here.
 End Module
 ".Replace(vbLf, vbCrLf)
 
     Shared ReadOnly Sorted As String = "Imports System.Runtime.InteropServices
 
-Public Class Demo
+Public MustInherit Class Demo
 
     Private Count As Integer
 
@@ -86,6 +93,8 @@ Public Class Demo
         Count = a + b
     End Sub
 
+    Public Property Label As String
+
     Public Property Middle As Integer
         Get
             Return Count
@@ -95,9 +104,14 @@ Public Class Demo
         End Set
     End Property
 
-    ' Zeta comes last.
+    Public MustOverride Sub Reset()
+
+    ' This Sub comes last.
     Public Sub Zeta()
-        Count += 1
+        Dim Bump As Action = Sub()
+                                 Count += 1
+                             End Sub
+        Bump()
     End Sub
 'End sorted methods ************
 
@@ -114,6 +128,7 @@ Module Helpers
     End Sub
 'End sorted methods ************
 
+    ' Helpers ends here.
 End Module
 
 ".Replace(vbLf, vbCrLf)
@@ -153,14 +168,21 @@ End Module
 
         Run("-fDemo.vb")
         Assert.Equal(Sorted, File.ReadAllText(Demo))
+
+        ' A full disk takes no backup, so the file stays as it is.
+        File.Delete(Demo & ".undo")
+        File.WriteAllText(Demo, Original)
+        Process.Start("ln", "-s /dev/full " & Demo & ".undo").WaitForExit()
+        Run("-fDemo.vb")
+        Assert.Equal(Original, File.ReadAllText(Demo))
     End Sub
 
     <Fact>
     Public Sub SortOrderPutsFunctionsThenSubsThenProperties()
         Run("-fDemo.vb -sBAC")
-        Dim Names = From Header In Regex.Matches(File.ReadAllText(Demo), "^    (?:Public )?(?:Sub|Function|Property) (\w+)", RegexOptions.Multiline).Cast(Of Match)()
+        Dim Names = From Header In Regex.Matches(File.ReadAllText(Demo), "^    (?:Public )?(?:MustOverride )?(?:Sub|Function|Property) (\w+)", RegexOptions.Multiline).Cast(Of Match)()
                     Select Header.Groups(1).Value
-        Assert.Equal({"Alpha", "Beta", "Zeta", "Middle", "Gamma", "Omega"}, Names)
+        Assert.Equal({"Alpha", "Beta", "Reset", "Zeta", "Label", "Middle", "Gamma", "Omega"}, Names)
     End Sub
 
     <Fact>
@@ -177,7 +199,7 @@ End Module
                 Next
 
                 Assert.Contains("'Begin Enum...." & vbCrLf & "    Public Enum Kind", Shown)
-                Assert.Contains("'Begin Sub...." & vbCrLf & "    ' Zeta comes last." & vbCrLf & "    Public Sub Zeta()" & vbCrLf & "        Count += 1" & vbCrLf & "    End Sub" & vbCrLf & "'End Sub....", Shown)
+                Assert.Contains("'Begin Property...." & vbCrLf & "    Public Property Label As String" & vbCrLf & "'End Property....", Shown)
                 Assert.Equal(Sorted, Regex.Replace(Shown, "'(Begin|End) \w+\.\.\.\.\r\n", ""))
                 Assert.False(Program.HasExited)
             Finally

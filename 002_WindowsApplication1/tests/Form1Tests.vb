@@ -32,8 +32,13 @@ Public Class Form1Tests
         File.WriteAllText(Path.Combine(Folder, LayoutFile), "Public Class Layout
 
     Private Size As Integer
+    Public Delegate Sub Resized(ByVal NewSize As Integer)
 
     Public Sub Resize(ByVal NewSize As Integer)
+        ' Like Sub Grow(NewSize), but without the check.
+        AddHandler Changed, Sub(s, e)
+                                Size += 1
+                            End Sub
         Size = NewSize
     End Sub
 
@@ -58,12 +63,15 @@ Module Shapes
         Return 1
     End Function
 
+    Delegate Sub Drawn()
+
 End Module
 ".Replace(vbLf, vbCrLf))
 
         Assert.Equal("Public Class Layout
 
     Private Size As Integer
+    Public Delegate Sub Resized(ByVal NewSize As Integer)
 
     Public Function Area() As Integer
         Return Size * Size
@@ -76,11 +84,19 @@ End Module
     End Property
 
     Public Sub Resize(ByVal NewSize As Integer)
+        ' Like Sub Grow(NewSize), but without the check.
+        AddHandler Changed, Sub(s, e)
+                                Size += 1
+                            End Sub
         Size = NewSize
     End Sub
 End Class
 
 Module Shapes
+
+
+
+    Delegate Sub Drawn()
 
     Function Count() As Integer
         Return 1
@@ -93,8 +109,8 @@ End Module
     End Sub
 
     <Fact>
-    Public Sub ShowsAnEmptyWindowWhenTheFileIsMissing()
-        Assert.Equal("", ShownText(NewFolder()).Trim())
+    Public Sub ShowsWhyWhenTheFileIsMissing()
+        Assert.Contains("LayoutFrm.vb", ShownText(NewFolder()))
     End Sub
 
 End Class
