@@ -2,8 +2,6 @@ Imports System.IO
 
 Public Class Form1
 
-    Private InScope As Boolean
-
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' On an error, execution goes on at the next statement; the error is shown in place of the
@@ -19,7 +17,6 @@ Public Class Form1
         Dim Methods(-1) As MethodStruct
         Dim Method As New MethodStruct
         Dim MethodName() As String = {}
-        Dim MethodCode As String = ""
         Dim MethodEndString As String = ""
 
         Dim cnt As Integer
