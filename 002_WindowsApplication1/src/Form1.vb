@@ -30,7 +30,7 @@ Public Class Form1
                 '----------------------------------
                 Array.Sort(Methods)
                 '----------------------------------
-                sb = sb.TrimEnd(CChar(vbCr), CChar(vbLf)) & vbCrLf
+                sb = sb.TrimEnd(ControlChars.Cr, ControlChars.Lf) & vbCrLf
                 '----------------------------------
                 For Each Method In Methods
                     sb &= Method.Code
@@ -42,8 +42,7 @@ Public Class Form1
                 '----------------------------------
                 If IsMethod(Line.Trim) Then
                     '----------------------------------
-                    Dim M As String = Line.Substring(0, Line.IndexOf("("))
-                    MethodName = M.Split(CChar(" "))
+                    MethodName = Line.Substring(0, Line.IndexOf("(")).Split(" "c)
                     ' Reversing puts the name at index 0 and the keyword at index 1, whatever
                     ' modifiers or indent come first. For "    Private Sub Foo" this gives "Foo",
                     ' then "Sub".
